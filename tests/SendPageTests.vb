@@ -8,6 +8,7 @@ Imports Xunit
 Public Class SiteFixture
     Implements IDisposable
 
+    Private Const PageUrl As String = "http://127.0.0.1:8080/default.aspx"
     Public Client As New HttpClient()
     Private server As Process
     Private nginx As Process
@@ -22,7 +23,7 @@ Public Class SiteFixture
         ' The first request compiles the page, so wait until it answers.
         For i As Int32 = 1 To 120
             Try
-                If Client.GetAsync("http://127.0.0.1:8080/default.aspx").Result.IsSuccessStatusCode Then Return
+                If Client.GetAsync(PageUrl).Result.IsSuccessStatusCode Then Return
             Catch ex As Exception
             End Try
             Threading.Thread.Sleep(1000)
@@ -40,7 +41,7 @@ Public Class SiteFixture
     ' Posts the send form as a browser does, with the fields of a fresh page, and returns the
     ' texts of labelStatus and validator1.
     Public Function Send(ByVal port As String) As String()
-        Dim page As String = Client.GetStringAsync("http://127.0.0.1:8080/default.aspx").Result
+        Dim page As String = Client.GetStringAsync(PageUrl).Result
         Dim fields As New Dictionary(Of String, String)
         For Each m As Match In Regex.Matches(page, "name=""(__\w+)"" id=""\w+"" value=""([^""]*)""")
             fields(m.Groups(1).Value) = m.Groups(2).Value
@@ -52,7 +53,7 @@ Public Class SiteFixture
         fields("textSubject") = "Hello"
         fields("textMessage") = "A short message."
         fields("buttonSend") = "Send"
-        Dim answer As String = Client.PostAsync("http://127.0.0.1:8080/default.aspx", _
+        Dim answer As String = Client.PostAsync(PageUrl, _
             New FormUrlEncodedContent(fields)).Result.Content.ReadAsStringAsync().Result
         Return New String() { _
             Regex.Match(answer, "<span id=""labelStatus"">(.*?)</span>").Groups(1).Value, _
